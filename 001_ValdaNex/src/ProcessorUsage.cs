@@ -1,0 +1,639 @@
+using System;
+using System.Reflection;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using Microsoft.Win32;
+using System.Runtime.InteropServices.ComTypes;
+using System.Security;
+using System.Threading;
+using System.Collections;
+namespace ValdaNex
+{
+  /// <summary>
+  /// Levels start at 1, so default(ProcessorUsage), which is 0, is not a named member.
+  /// </summary>
+  [Guid("E5A94E82-AA68-4DC2-830E-45E3AE31ECBF")]
+  public enum ProcessorUsage
+  {
+    BWMinimum = 1,
+    BWNormal = 2,
+    BWHigh = 3,
+    BWMaximum = 4
+  }
+
+	/// <summary>
+	/// Receives the component's callbacks on behalf of one subscription. Each instance has exactly
+	/// one non-null delegate; callbacks for the other events are ignored by that instance.
+	/// </summary>
+	[ClassInterface(ClassInterfaceType.None)]
+	[TypeLibType(TypeLibTypeFlags.FHidden)]
+	public sealed class __MaqZip_SinkHelper : __MaqZip
+	{
+		/// <summary>
+		/// Cookie returned by Advise. Remove needs it to detach this sink.
+		/// </summary>
+		public int m_dwCookie;
+
+		public __MaqZip_ProgressEventHandler m_ProgressDelegate;
+
+		public __MaqZip_FinishedEventHandler m_FinishedDelegate;
+
+		public __MaqZip_CreatingDirEventHandler m_CreatingDirDelegate;
+
+		public __MaqZip_ErrorcodeEventHandler m_ErrorcodeDelegate;
+
+		public __MaqZip_SystemErrorCodeEventHandler m_SystemErrorCodeDelegate;
+
+		public __MaqZip_SplitZipFileProgressEventHandler m_SplitZipFileProgressDelegate;
+
+		public __MaqZip_ZipFileInformationEventHandler m_ZipFileInformationDelegate;
+
+		/// <summary>
+		/// The value is passed by ref, so a handler that changes it hands the new value back to the
+		/// native caller. The same applies to every ref parameter below.
+		/// </summary>
+		public void Progress(ref int value)
+		{
+			if (m_ProgressDelegate != null)
+			{
+				m_ProgressDelegate(ref value);
+			}
+		}
+
+		public void Finished()
+		{
+			if (m_FinishedDelegate != null)
+			{
+				m_FinishedDelegate();
+			}
+		}
+
+		public void CreatingDir()
+		{
+			if (m_CreatingDirDelegate != null)
+			{
+				m_CreatingDirDelegate();
+			}
+		}
+
+		public void Errorcode(ref int code, ref string message)
+		{
+			if (m_ErrorcodeDelegate != null)
+			{
+				m_ErrorcodeDelegate(ref code, ref message);
+			}
+		}
+
+		public void SystemErrorCode(ref int code, ref string message)
+		{
+			if (m_SystemErrorCodeDelegate != null)
+			{
+				m_SystemErrorCodeDelegate(ref code, ref message);
+			}
+		}
+
+		public void SplitZipFileProgress(ref int value)
+		{
+			if (m_SplitZipFileProgressDelegate != null)
+			{
+				m_SplitZipFileProgressDelegate(ref value);
+			}
+		}
+
+		/// <summary>
+		/// The arguments are passed through in the same order with no checks or conversion. If the
+		/// delegate signature changes, it must keep this order.
+		/// </summary>
+		public void ZipFileInformation(ref string fileName, ref int value1, ref int value2, ref int value3, ref int value4, ref int value5, ref int value6, ref string text, ref int value7, ref int value8, ref int value9, ref int value10, ref int value11, ref int value12)
+		{
+			if (m_ZipFileInformationDelegate != null)
+			{
+				m_ZipFileInformationDelegate(ref fileName, ref value1, ref value2, ref value3, ref value4, ref value5, ref value6, ref text, ref value7, ref value8, ref value9, ref value10, ref value11, ref value12);
+			}
+		}
+
+		/// <summary>
+		/// Starts with cookie 0 and no delegates. The provider sets the cookie and one delegate
+		/// right after Advise.
+		/// </summary>
+		internal __MaqZip_SinkHelper()
+		{
+			m_dwCookie = 0;
+			m_ProgressDelegate = null;
+			m_FinishedDelegate = null;
+			m_CreatingDirDelegate = null;
+			m_ErrorcodeDelegate = null;
+			m_SystemErrorCodeDelegate = null;
+			m_SplitZipFileProgressDelegate = null;
+			m_ZipFileInformationDelegate = null;
+		}
+	}
+
+	internal sealed partial class __MaqZip_EventProvider : __MaqZip_Event, IDisposable
+	{
+		private IConnectionPointContainer m_ConnectionPointContainer;
+
+		/// <summary>
+		/// Holds the sinks currently advised, in the order they were added. It is null whenever no
+		/// connection point is held.
+		/// </summary>
+		private ArrayList m_aEventSinkHelpers;
+
+		private IConnectionPoint m_ConnectionPoint;
+
+		/// <summary>
+		/// Finds the connection point for the event interface named by riid and starts an empty
+		/// sink list. It runs only while m_ConnectionPoint is null, so it never drops sinks that
+		/// are still advised.
+		/// </summary>
+		private void Init()
+		{
+			IConnectionPoint ppCP = null;
+			Guid riid = new Guid(new byte[] { 209, 167, 37, 200, 9, 75, 140, 77, 147, 188, 189, 148, 23, 243, 184, 85 });
+			// If the component does not expose this interface, ppCP may come back null and the
+			// following Advise fails.
+			m_ConnectionPointContainer.FindConnectionPoint(ref riid, out ppCP);
+			m_ConnectionPoint = (IConnectionPoint) ppCP;
+			m_aEventSinkHelpers = new ArrayList();
+		}
+
+		public void add_Progress(__MaqZip_ProgressEventHandler val)
+		{
+			// Every add and remove locks this same object, so subscriptions from different threads
+			// cannot race on the list or the connection point.
+			Monitor.Enter(this);
+			try
+			{
+				// The connection point is looked up lazily on the first subscription, not in the
+				// constructor.
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				// Each subscription gets its own sink and its own cookie, so one native event can
+				// reach several sinks. Each sink forwards only the delegate it was built with.
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				// Advise runs before the sink is stored. If it throws, nothing is added to the
+				// list and the lock is still released in finally.
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_ProgressDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_Progress(__MaqZip_ProgressEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				// Before any add, or after the last remove, the list is null and removing does
+				// nothing.
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							// Only the first matching sink is removed. A handler added twice has
+							// two sinks with separate cookies and needs two removes.
+							if (sinkHelper.m_ProgressDelegate != null && sinkHelper.m_ProgressDelegate.Equals(val))
+							{
+								// The sink leaves the list before Unadvise runs. If Unadvise
+								// throws, the native side may still hold the sink, but the list no
+								// longer tracks its cookie.
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								// The count was read before RemoveAt, so count <= 1 means the sink
+								// just removed was the last one. The connection point is released
+								// and both fields are nulled, so the next add runs Init again and
+								// gets a fresh connection point.
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void add_Finished(__MaqZip_FinishedEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_FinishedDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_Finished(__MaqZip_FinishedEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							if (sinkHelper.m_FinishedDelegate != null && sinkHelper.m_FinishedDelegate.Equals(val))
+							{
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void add_CreatingDir(__MaqZip_CreatingDirEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_CreatingDirDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_CreatingDir(__MaqZip_CreatingDirEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							if (sinkHelper.m_CreatingDirDelegate != null && sinkHelper.m_CreatingDirDelegate.Equals(val))
+							{
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void add_Errorcode(__MaqZip_ErrorcodeEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_ErrorcodeDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_Errorcode(__MaqZip_ErrorcodeEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							if (sinkHelper.m_ErrorcodeDelegate != null && sinkHelper.m_ErrorcodeDelegate.Equals(val))
+							{
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void add_SystemErrorCode(__MaqZip_SystemErrorCodeEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_SystemErrorCodeDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_SystemErrorCode(__MaqZip_SystemErrorCodeEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							if (sinkHelper.m_SystemErrorCodeDelegate != null && sinkHelper.m_SystemErrorCodeDelegate.Equals(val))
+							{
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void add_SplitZipFileProgress(__MaqZip_SplitZipFileProgressEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_SplitZipFileProgressDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_SplitZipFileProgress(__MaqZip_SplitZipFileProgressEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							if (sinkHelper.m_SplitZipFileProgressDelegate != null && sinkHelper.m_SplitZipFileProgressDelegate.Equals(val))
+							{
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void add_ZipFileInformation(__MaqZip_ZipFileInformationEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_ConnectionPoint == null)
+				{
+					Init();
+				}
+				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
+				int pdwCookie = 0;
+				m_ConnectionPoint.Advise(obj, out pdwCookie);
+				obj.m_dwCookie = pdwCookie;
+				obj.m_ZipFileInformationDelegate = val;
+				m_aEventSinkHelpers.Add(obj);
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		public void remove_ZipFileInformation(__MaqZip_ZipFileInformationEventHandler val)
+		{
+			Monitor.Enter(this);
+			try
+			{
+				if (m_aEventSinkHelpers != null)
+				{
+					int count = m_aEventSinkHelpers.Count;
+					int index = 0;
+					if (index < count)
+					{
+						while (true)
+						{
+							__MaqZip_SinkHelper sinkHelper = (__MaqZip_SinkHelper) m_aEventSinkHelpers[index];
+							if (sinkHelper.m_ZipFileInformationDelegate != null && sinkHelper.m_ZipFileInformationDelegate.Equals(val))
+							{
+								m_aEventSinkHelpers.RemoveAt(index);
+								m_ConnectionPoint.Unadvise(sinkHelper.m_dwCookie);
+								if (count <= 1)
+								{
+									Marshal.ReleaseComObject(m_ConnectionPoint);
+									m_ConnectionPoint = null;
+									m_aEventSinkHelpers = null;
+								}
+								break;
+							}
+							index += 1;
+							if (index >= count)
+							{
+								break;
+							}
+						}
+					}
+				}
+			}
+			finally
+			{
+				Monitor.Exit(this);
+			}
+		}
+
+		/// <summary>
+		/// The cast throws InvalidCastException if the object does not implement
+		/// IConnectionPointContainer. Nothing is advised until a handler is added.
+		/// </summary>
+		public __MaqZip_EventProvider(object unknown)
+		{
+			m_ConnectionPointContainer = (IConnectionPointContainer) unknown;
+		}
+
+		/// <summary>
+		/// Calls Object.Finalize through reflection and then suppresses the finalizer, so
+		/// finalization runs at most once, here. Sinks still in the list are not unadvised.
+		/// </summary>
+		public void Dispose()
+		{
+			typeof(object).GetMethod("Finalize", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(this, null);
+			GC.SuppressFinalize(this);
+		}
+	}
+}
