@@ -17,7 +17,7 @@ Module Module1
 
 
     Sub Main(ByVal args() As String)
-        ' Every file name used below (*.AGC, PDA Access.mdb, ID.txt, id.txt, ComLog.txt) is
+        ' Every file name used below (*.agc, PDA Access.mdb, id.txt, ComLog.txt) is
         ' relative to this folder.
         Console.WriteLine(CurDir)
         Dim VITipoTransformacion As String = ""
@@ -29,7 +29,7 @@ Module Module1
         VCRutaSDF = ""
         VCRutaMDB = ""
         If args.Length = 0 Then
-            If Dir("*.AGC") > "" Then
+            If Dir("*.agc") > "" Then
                 VCRutaMDB = ""
                 VCRutaSDF = ""
                 Dim VECalendario As New Ventana(1)
@@ -690,9 +690,9 @@ Module Module1
                         Try
                             If VIIDPDA > "" Then
                                 If VIRapi.DeviceFileExists(VIIDPDA) Then
-                                    ' ID.txt is pulled into the working folder before the SDF is
+                                    ' id.txt is pulled into the working folder before the SDF is
                                     ' sent, overwriting any local copy.
-                                    VIRapi.CopyFileFromDevice("ID.txt", VIIDPDA, True)
+                                    VIRapi.CopyFileFromDevice("id.txt", VIIDPDA, True)
                                 End If
                             End If
                             VIRapi.CopyFileToDevice(VIRutaArchivoOrigen, VIRutaArchivoPDA, True)
@@ -729,8 +729,8 @@ Module Module1
     End Sub
     Sub DevolverID()
         ' The Integer 0 becomes "0", a pull from the device: id.txt beside the program is copied
-        ' into the local ID.txt.
-        CopiarArchivo(0, "ID.txt", "id.txt")
+        ' into the local id.txt.
+        CopiarArchivo(0, "id.txt", "id.txt")
     End Sub
 
     ''' <summary>

@@ -45,9 +45,9 @@ Public Class Ventana
                 Dim VICtrlZip As Boolean
                 'comprobar que dentro tiene los archivos que debe contener
 
-                VICtrlZip = Dir("auxiliar\PDA Access.mdb") > "" And _
-                            Dir("auxiliar\AGC00PDA.sdf") > "" And _
-                            Dir("auxiliar\ID.txt") > ""
+                VICtrlZip = Dir("Auxiliar\PDA Access.mdb") > "" And _
+                            Dir("Auxiliar\AGC00PDA.sdf") > "" And _
+                            Dir("Auxiliar\id.txt") > ""
                 If VICtrlZip = True Then
                     'Muy bien el zip no ha sido manipulado
                     Kill(tipofich)
@@ -68,9 +68,9 @@ Public Class Ventana
             Loop
 
             ' Checked again because the loop can end without any valid package.
-            Dim VICtrlUncompres As Boolean = Dir("auxiliar\PDA Access.mdb") > "" And _
-                Dir("auxiliar\AGC00PDA.sdf") > "" And _
-                Dir("auxiliar\ID.txt") > ""
+            Dim VICtrlUncompres As Boolean = Dir("Auxiliar\PDA Access.mdb") > "" And _
+                Dir("Auxiliar\AGC00PDA.sdf") > "" And _
+                Dir("Auxiliar\id.txt") > ""
 
             If VICtrlUncompres Then
                 'Actualizar las BBDD si identificador
@@ -78,7 +78,7 @@ Public Class Ventana
                 If Dir("id.txt") > "" Then
                     Dim VIFich1 As String
                     Dim VIFich2 As String
-                    VIFich1 = "Id.txt"
+                    VIFich1 = "id.txt"
                     ' Only the first line of each id.txt is compared.
                     Using sr As StreamReader = File.OpenText(VIFich1)
                         VIFich1 = sr.ReadLine()
@@ -96,9 +96,9 @@ Public Class Ventana
                     If VIFich2 = VIFich1 Then
 
                         'Copiar PDA Access.mdb desde el fichero zip a raiz
-                        FileCopy("auxiliar\PDA Access.mdb", "PDA Access.mdb")
+                        FileCopy("Auxiliar\PDA Access.mdb", "PDA Access.mdb")
                         'Copiar AGC00PDA.sdf desde el fichero zip a raiz
-                        FileCopy("auxiliar\AGC00PDA.sdf", "AGC00PDA.sdf")
+                        FileCopy("Auxiliar\AGC00PDA.sdf", "AGC00PDA.sdf")
 
                         ' These paths change only when the identifiers match.
                         VCRutaMDB = "PDA Access.mdb"
