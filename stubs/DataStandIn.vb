@@ -190,11 +190,15 @@ Namespace Stubs
     Friend Class SqlCeDateTime
         Inherits DateFunction
 
+        Private Shared ReadOnly MonthDayYear As CultureInfo = CType(CultureInfo.InvariantCulture.Clone(), CultureInfo)
+
+        Shared Sub New()
+            MonthDayYear.DateTimeFormat.Calendar.TwoDigitYearMax = 2049
+        End Sub
+
         Protected Overrides Function Parse(text As String) As Date
             If text.Trim() = "" Then Return New Date(1900, 1, 1)
-            Dim monthDayYear As CultureInfo = CType(CultureInfo.InvariantCulture.Clone(), CultureInfo)
-            monthDayYear.DateTimeFormat.Calendar.TwoDigitYearMax = 2049
-            Return Date.ParseExact(text.Trim(), {"M/d/yy", "M/d/yyyy"}, monthDayYear, DateTimeStyles.None)
+            Return Date.ParseExact(text.Trim(), {"M/d/yy", "M/d/yyyy"}, MonthDayYear, DateTimeStyles.None)
         End Function
     End Class
 
