@@ -29,10 +29,10 @@ Namespace AxValdaNex
         Public Function ZipCompress(folder As String, fileNames As String, destinationFolder As String, zipName As String, options As String) As Boolean
             Return Work(Sub()
                             Dim names As MatchCollection = Regex.Matches(fileNames, """([^""]*)""|(\S+)")
-                            Using zip As New ZipArchive(New FileStream(LocalPath(destinationFolder, zipName), FileMode.Create), ZipArchiveMode.Create)
+                            Using zip As New ZipArchive(New FileStream(Stubs.DesktopPath.Local(destinationFolder, zipName), FileMode.Create), ZipArchiveMode.Create)
                                 For i As Integer = 0 To names.Count - 1
                                     Dim name As String = names(i).Groups(1).Value & names(i).Groups(2).Value
-                                    zip.CreateEntryFromFile(LocalPath(folder, name), name)
+                                    zip.CreateEntryFromFile(Stubs.DesktopPath.Local(folder, name), name)
                                     Progress((i + 1) * 100 \ names.Count)
                                 Next
                             End Using
@@ -42,10 +42,10 @@ Namespace AxValdaNex
         ''' <summary>Unpacks the entries that match the pattern; "-o" overwrites files already there.</summary>
         Public Function ZipUncompress(package As String, pattern As String, destinationFolder As String, options As String) As Boolean
             Return Work(Sub()
-                            Using zip As ZipArchive = ZipFile.OpenRead(LocalPath(package))
+                            Using zip As ZipArchive = ZipFile.OpenRead(Stubs.DesktopPath.Local(package))
                                 Dim entries As List(Of ZipArchiveEntry) = zip.Entries.Where(Function(entry) entry.Name <> "" AndAlso entry.FullName Like pattern).ToList()
                                 For i As Integer = 0 To entries.Count - 1
-                                    Dim target As String = LocalPath(destinationFolder, entries(i).FullName)
+                                    Dim target As String = Stubs.DesktopPath.Local(destinationFolder, entries(i).FullName)
                                     Directory.CreateDirectory(Path.GetDirectoryName(target))
                                     If options.Contains("-o") OrElse Not File.Exists(target) Then entries(i).ExtractToFile(target, True)
                                     Progress((i + 1) * 100 \ entries.Count)
@@ -77,10 +77,6 @@ Namespace AxValdaNex
                 sink.Progress(position)
             Next
         End Sub
-
-        Private Shared Function LocalPath(ParamArray parts() As String) As String
-            Return Path.Combine(parts).Replace("\"c, Path.DirectorySeparatorChar)
-        End Function
 
         Public Sub FindConnectionPoint(ByRef riid As Guid, ByRef ppCP As IConnectionPoint) Implements IConnectionPointContainer.FindConnectionPoint
             ppCP = If(riid = GetType(__MaqZip).GUID, Me, Nothing)

@@ -29,7 +29,7 @@ Namespace Stubs
         ''' <summary>Opens the file named by Data Source="..." or Data Source=...;</summary>
         Public Sub Open()
             Dim file As String = Regex.Match(ConnectionString, "Data Source\s*=\s*""?([^"";]*)", RegexOptions.IgnoreCase).Groups(1).Value
-            Dim builder As New SqliteConnectionStringBuilder With {.DataSource = file.Trim().Replace("\"c, IO.Path.DirectorySeparatorChar), .FailIfMissing = True}
+            Dim builder As New SqliteConnectionStringBuilder With {.DataSource = DesktopPath.Local(file.Trim()), .FailIfMissing = True}
             Sqlite = New SqliteConnection(builder.ToString())
             Sqlite.Open()
         End Sub

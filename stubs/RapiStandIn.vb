@@ -53,9 +53,10 @@ Namespace OpenNETCF.Desktop.Communication
             Dim list As New FileList
             Dim separator As Integer = fileName.LastIndexOf("\"c)
             Dim folder As String = DevicePath(fileName.Substring(0, separator))
+            Dim wildcard As String = LCase(fileName.Substring(separator + 1))
             If Directory.Exists(folder) Then
                 For Each entry As String In Directory.GetFileSystemEntries(folder)
-                    If LCase(Path.GetFileName(entry)) Like LCase(fileName.Substring(separator + 1)) Then list.Add(New FileInformation With {.FileName = Path.GetFileName(entry)})
+                    If LCase(Path.GetFileName(entry)) Like wildcard Then list.Add(New FileInformation With {.FileName = Path.GetFileName(entry)})
                 Next
             End If
             Return list
@@ -75,17 +76,12 @@ Namespace OpenNETCF.Desktop.Communication
         End Function
 
         Public Sub CopyFileFromDevice(localFile As String, deviceFile As String, overwrite As Boolean)
-            File.Copy(DevicePath(deviceFile), LocalPath(localFile), overwrite)
+            File.Copy(DevicePath(deviceFile), Stubs.DesktopPath.Local(localFile), overwrite)
         End Sub
 
         Public Sub CopyFileToDevice(localFile As String, deviceFile As String, overwrite As Boolean)
-            File.Copy(LocalPath(localFile), DevicePath(deviceFile), overwrite)
+            File.Copy(Stubs.DesktopPath.Local(localFile), DevicePath(deviceFile), overwrite)
         End Sub
-
-        ''' <summary>The desktop path with its backslashes turned into this system's separator.</summary>
-        Private Shared Function LocalPath(fileName As String) As String
-            Return fileName.Replace("\"c, Path.DirectorySeparatorChar)
-        End Function
 
         ''' <summary>Where a device path lies in the folder: each part as it exists in any case, or as given.</summary>
         Private Function DevicePath(fileName As String) As String
