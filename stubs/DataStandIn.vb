@@ -14,14 +14,18 @@ Namespace Stubs
         Shared Sub New()
             SqliteFunction.RegisterFunction(GetType(SqlCeDateTime))
             SqliteFunction.RegisterFunction(GetType(JetDateTime))
+            SqliteFunction.RegisterFunction(GetType(JetNumber))
         End Sub
 
         Friend Sqlite As SqliteConnection
         ' The SQL function that turns text into a date as this engine does.
         Friend ReadOnly DateFunction As String
+        ' The SQL function that turns text into a number as this engine does, or Nothing to leave it to SQLite.
+        Friend ReadOnly NumberFunction As String
 
-        Protected Sub New(dateFunction As String)
+        Protected Sub New(dateFunction As String, Optional numberFunction As String = Nothing)
             Me.DateFunction = dateFunction
+            Me.NumberFunction = numberFunction
         End Sub
 
         Public Property ConnectionString As String
@@ -72,7 +76,7 @@ Namespace Stubs
                 sql = Regex.Replace(sql, "INFORMATION_SCHEMA\.COLUMNS", ColumnsView, RegexOptions.IgnoreCase)
                 sql = Regex.Replace(sql, "convert\s*\(\s*datetime\s*,", connection.DateFunction & "(", RegexOptions.IgnoreCase)
                 Dim insert As Match = Regex.Match(sql, "^\s*insert\s+into\s+(\w+)", RegexOptions.IgnoreCase)
-                If insert.Success Then ConvertDatesOnInsert(insert.Groups(1).Value)
+                If insert.Success Then ConvertOnInsert(insert.Groups(1).Value)
                 Using command As New SqliteCommand(sql, connection.Sqlite)
                     Return work(command)
                 End Using
@@ -84,21 +88,23 @@ Namespace Stubs
         End Function
 
         ''' <summary>
-        ''' Text inserted into a DateTime column is converted as the engine converts it, and the
-        ''' insert fails when it is no date: a temporary trigger on the table does it.
+        ''' Text inserted into a DateTime column, or into a number column where the engine has a
+        ''' number function, is converted as the engine converts it, and the insert fails when it
+        ''' is no date or no number: a temporary trigger on the table does it.
         ''' </summary>
-        Private Sub ConvertDatesOnInsert(table As String)
+        Private Sub ConvertOnInsert(table As String)
             Dim columns As New List(Of String)
-            Using info As New SqliteCommand("SELECT name FROM pragma_table_info(@table) WHERE lower(type) = 'datetime'", connection.Sqlite)
+            Using info As New SqliteCommand("SELECT name, lower(type) FROM pragma_table_info(@table) WHERE lower(type) IN ('datetime', 'int', 'money', 'float')", connection.Sqlite)
                 info.Parameters.AddWithValue("@table", table)
                 Using reader As SqliteDataReader = info.ExecuteReader()
                     While reader.Read()
-                        columns.Add("[" & reader.GetString(0) & "] = " & connection.DateFunction & "([" & reader.GetString(0) & "])")
+                        Dim convert As String = If(reader.GetString(1) = "datetime", connection.DateFunction, connection.NumberFunction)
+                        If convert IsNot Nothing Then columns.Add("[" & reader.GetString(0) & "] = " & convert & "([" & reader.GetString(0) & "])")
                     End While
                 End Using
             End Using
             If columns.Count = 0 Then Return
-            Using trigger As New SqliteCommand("CREATE TEMP TRIGGER IF NOT EXISTS [" & table & "_dates] AFTER INSERT ON main.[" & table & "]" &
+            Using trigger As New SqliteCommand("CREATE TEMP TRIGGER IF NOT EXISTS [" & table & "_convert] AFTER INSERT ON main.[" & table & "]" &
                                                " BEGIN UPDATE [" & table & "] SET " & String.Join(", ", columns) & " WHERE rowid = NEW.rowid; END", connection.Sqlite)
                 trigger.ExecuteNonQuery()
             End Using
@@ -166,22 +172,33 @@ Namespace Stubs
     End Class
 
     ''' <summary>
-    ''' Turns text into a date, stored as SQLite's ISO text; other values pass as they are. Text that
-    ''' is no date is returned as the exception, not thrown: Mono.Data.Sqlite makes it the statement's
+    ''' Turns text into the value it stands for; other values pass as they are. Text that stands for
+    ''' none is returned as the exception, not thrown: Mono.Data.Sqlite makes it the statement's
     ''' error, so the insert fails and is undone.
     ''' </summary>
-    Friend MustInherit Class DateFunction
+    Friend MustInherit Class TextFunction
         Inherits SqliteFunction
 
-        Protected MustOverride Function Parse(text As String) As Date
+        Protected MustOverride Function Convert(text As String) As Object
 
         Public Overrides Function Invoke(args() As Object) As Object
             If TypeOf args(0) IsNot String Then Return args(0)
             Try
-                Return Parse(CStr(args(0))).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
+                Return Convert(CStr(args(0)))
             Catch ex As FormatException
                 Return ex
             End Try
+        End Function
+    End Class
+
+    ''' <summary>Turns text into a date, stored as SQLite's ISO text.</summary>
+    Friend MustInherit Class DateFunction
+        Inherits TextFunction
+
+        Protected MustOverride Function Parse(text As String) As Date
+
+        Protected Overrides Function Convert(text As String) As Object
+            Return Parse(text).ToString("yyyy-MM-dd HH:mm:ss", CultureInfo.InvariantCulture)
         End Function
     End Class
 
@@ -209,6 +226,16 @@ Namespace Stubs
 
         Protected Overrides Function Parse(text As String) As Date
             Return Date.Parse(text, CultureInfo.CurrentCulture)
+        End Function
+    End Class
+
+    ''' <summary>Jet: as the current culture reads numbers.</summary>
+    <SqliteFunction(Name:="JET_NUMBER", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Friend Class JetNumber
+        Inherits TextFunction
+
+        Protected Overrides Function Convert(text As String) As Object
+            Return Double.Parse(text, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.CurrentCulture)
         End Function
     End Class
 End Namespace
@@ -254,7 +281,7 @@ Namespace System.Data.OleDb
         Private Const Failed As Integer = -2147467259
 
         Public Sub New()
-            MyBase.New("JET_DATETIME")
+            MyBase.New("JET_DATETIME", "JET_NUMBER")
         End Sub
 
         Friend Overrides Function Fault(ex As Exception) As Exception

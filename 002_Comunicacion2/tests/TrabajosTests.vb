@@ -15,9 +15,9 @@ Public Class TrabajosTests
     Public Sub Export_pulls_the_sdf_and_rebuilds_its_FAW_tables_in_the_mdb()
         File.WriteAllText(sdf, "")
         File.WriteAllText(mdb, "")
-        Ejecutar(carpeta, pda, "C", "-TIPO:0", "-BSDF:AGC00PDA.sdf", "-BMDB:PDA Access.mdb")
+        Ejecutar(carpeta, pda, "es_ES.UTF-8", "-TIPO:0", "-BSDF:AGC00PDA.sdf", "-BMDB:PDA Access.mdb")
         Assert.Equal("FAW4APDA", Consulta(mdb, "SELECT name FROM sqlite_master"))
-        Assert.Equal("A1|3|2024-03-05", Consulta(mdb, "SELECT * FROM FAW4APDA"))
+        Assert.Equal("A1|3|2024-03-05|1.25", Consulta(mdb, "SELECT * FROM FAW4APDA"))
     End Sub
 
     <Fact>
@@ -80,7 +80,7 @@ Public Class TrabajosTests
         File.WriteAllText(mdb, "")
         File.WriteAllText(sdf, "")
         Ejecutar(carpeta, pda, "C")
-        Assert.Equal("A1|3|2024-03-05", Consulta(mdb, "SELECT * FROM FAW4APDA"))
+        Assert.Equal("A1|3|2024-03-05|1.25", Consulta(mdb, "SELECT * FROM FAW4APDA"))
         Assert.Equal("PDA Access.mdb,id.txt", Nombres(Path.Combine(carpeta, "TraspasoPDA.agc")))
         Assert.False(File.Exists(id))
     End Sub
