@@ -170,12 +170,12 @@ Module Module1
         End Using
 
         ' Runs only after an SDF-to-MDB pass started with this flag set. It removes the local
-        ' id.txt fetched by DevolverID.
+        ' id.txt fetched by DevolverID, where the fetch succeeded.
         If VIBorrarPreguntar = True Then
             If VITipoTransformacion = 0 Then
                 Dim VEventana As New Ventana(0)
                 VEventana.Dispose()
-                Kill("id.txt")
+                If Dir("id.txt") > "" Then Kill("id.txt")
             Else
 
             End If
@@ -371,9 +371,17 @@ Module Module1
                                 VcSentencia = VcSentencia & ","
                             End If
                             If VrDataReader2.IsDBNull(VI) Then
-                                ' A null source value is sent as an empty string literal, whatever
-                                ' the column type.
-                                VcSentencia = VcSentencia & "''"
+                                ' A null source value is sent as NULL for a date (the fixed schema's
+                                ' dates are nullable), as 0, the number columns' default, for a
+                                ' number, and as an empty string literal otherwise.
+                                Select Case VrDataReader2.GetFieldType(VI).FullName
+                                    Case "System.DateTime"
+                                        VcSentencia = VcSentencia & "NULL"
+                                    Case "System.Decimal", "System.Int32", "System.Double"
+                                        VcSentencia = VcSentencia & "0"
+                                    Case Else
+                                        VcSentencia = VcSentencia & "''"
+                                End Select
                             Else
                                 Select Case VrDataReader2.GetFieldType(VI).FullName
                                     Case "System.DateTime"
@@ -406,10 +414,11 @@ Module Module1
                             'Esto tiene que ser que nos encontramos en la DESCRIPCION2 FAWMRND.DBo
                         Else
                             ' Other failed inserts, such as a repeated primary key in the fixed
-                            ' SDF schema, are swallowed, so that row is dropped with no log entry.
+                            ' SDF schema, drop that row and are logged.
                             Try
                                 VcComando3.ExecuteNonQuery()
                             Catch ex As Exception
+                                VCError = "Error al insertar en " & VcNombreTabla & ": " & ex.Message
                             End Try
                         End If
                     Loop
@@ -459,6 +468,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAW1X"
@@ -489,6 +499,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAW28"
@@ -502,6 +513,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAW2E"
@@ -514,6 +526,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAW2X"
@@ -535,6 +548,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAW4A"
@@ -546,6 +560,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAW9M"
@@ -578,6 +593,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
         VcNombreTabla = "FAWRND"
@@ -590,6 +606,7 @@ Module Module1
         VCSentencia = VCSentencia & ")"
         VcComando = New System.Data.SqlServerCe.SqlCeCommand(VCSentencia, VCConexionPDA)
         VrDataReader = VcComando.ExecuteReader
+        VrDataReader.Close()
         Console.Write(".")
 
     End Sub
@@ -613,7 +630,7 @@ Module Module1
         Dim VINombreArchivo As String
         Dim VIRutaArchivoOrigen As String
         If VIArchivoNuevo = True Then
-            VINombreArchivo = Dir(VCRutaSDF)
+            VINombreArchivo = Path.GetFileName(VCRutaSDF)
             VIRutaArchivoOrigen = VCRutaSDF
         Else
             VINombreArchivo = VIArchivoPDA
@@ -725,6 +742,7 @@ Module Module1
             VIRapi.Dispose()
         Else
             VCError = "Dispositivo desconectado"
+            VIRapi.Dispose()
         End If
     End Sub
     Sub DevolverID()
@@ -821,7 +839,8 @@ Module Module1
 
         'Esta funcion encuntra el formato de la fecha de la base de datos y
         'devuelve un entero que indica cual es.
-        VCError = ""
+        ' An earlier error, such as a failed copy from the device, stays at the head of the log.
+        If VCError > "" Then VCError = VCError & ". "
         Dim VIFechaCorrecta As Boolean = False
         Dim VIFecha As String = ""
         Dim VIConexion As System.Data.SqlServerCe.SqlCeCommand
@@ -854,11 +873,11 @@ Module Module1
                 VIConexion = New System.Data.SqlServerCe.SqlCeCommand(VISentenciaSQL, VCConexionPDA)
                 VIDataReader = VIConexion.ExecuteReader()
                 If VIDataReader.Read Then
-                    VIFecha = Format(VIDataReader.GetDateTime(0), "d")
+                    VIFecha = VIDataReader.GetDateTime(0).ToString("dd/MM/yy", Globalization.CultureInfo.InvariantCulture)
                 End If
-                ' The read-back is formatted with the desktop short date pattern, so a match needs
-                ' that pattern to print dd/MM/yy. Under any other pattern no order matches and the
-                ' result falls back to 0.
+                VIDataReader.Close()
+                ' The read-back is printed dd/MM/yy whatever the desktop culture. Where no order
+                ' matches, the result falls back to 0.
                 If VIFecha = "31/01/40" Then
                     VIFechaCorrecta = True
                     Exit Do

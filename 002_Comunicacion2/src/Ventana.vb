@@ -45,9 +45,10 @@ Public Class Ventana
                 Dim VICtrlZip As Boolean
                 'comprobar que dentro tiene los archivos que debe contener
 
-                VICtrlZip = Dir("Auxiliar\PDA Access.mdb") > "" And _
-                            Dir("Auxiliar\AGC00PDA.sdf") > "" And _
-                            Dir("Auxiliar\id.txt") > ""
+                ' File.Exists, not Dir, so that Dir() below still walks the .agc files.
+                VICtrlZip = File.Exists(IO.Path.Combine("Auxiliar", "PDA Access.mdb")) And _
+                            File.Exists(IO.Path.Combine("Auxiliar", "AGC00PDA.sdf")) And _
+                            File.Exists(IO.Path.Combine("Auxiliar", "id.txt"))
                 If VICtrlZip = True Then
                     'Muy bien el zip no ha sido manipulado
                     Kill(tipofich)

@@ -58,8 +58,15 @@ Public Class TrabajosTests
         File.WriteAllText(Path.Combine(origen, "AGC00PDA.sdf"), "")
         File.WriteAllText(Path.Combine(origen, "id.txt"), IdPda)
         ZipFile.CreateFromDirectory(origen, Path.Combine(carpeta, "Recibido.agc"))
+        ' The package that Dir walks first lacks the SDF: it is left, and the next one is taken.
+        ZipFile.CreateFromDirectory(origen, Path.Combine(carpeta, "Otro.agc"))
+        Dim rechazado As String = Directory.GetFiles(carpeta, "*.agc")(0)
+        Using paquete As ZipArchive = ZipFile.Open(rechazado, ZipArchiveMode.Update)
+            paquete.GetEntry("AGC00PDA.sdf").Delete()
+        End Using
         Ejecutar(carpeta, pda, "C")
-        Assert.Equal("AGC00PDA.sdf,ComLog.txt,PDA Access.mdb,id.txt", Nombres(carpeta))
+        Assert.Equal("AGC00PDA.sdf,ComLog.txt,PDA Access.mdb,id.txt", Nombres(carpeta).Replace(Path.GetFileName(rechazado) & ",", ""))
+        Assert.True(File.Exists(rechazado))
         Assert.Equal("F-01", Consulta(sdfPda, "SELECT [Ref#Documento] FROM FAW1X"))
     End Sub
 
@@ -77,8 +84,8 @@ Public Class TrabajosTests
 
     <Fact>
     Public Sub With_the_mdb_the_export_is_packed_with_the_id()
+        ' No local SDF yet: the PDA's is pulled all the same.
         File.WriteAllText(mdb, "")
-        File.WriteAllText(sdf, "")
         Ejecutar(carpeta, pda, "C")
         Assert.Equal("A1|3|2024-03-05|1.25", Consulta(mdb, "SELECT * FROM FAW4APDA"))
         Assert.Equal("PDA Access.mdb,id.txt", Nombres(Path.Combine(carpeta, "TraspasoPDA.agc")))
