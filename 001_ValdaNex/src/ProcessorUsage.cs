@@ -49,14 +49,14 @@ namespace ValdaNex
 		public __MaqZip_ZipFileInformationEventHandler m_ZipFileInformationDelegate;
 
 		/// <summary>
-		/// The value is passed by ref, so a handler that changes it hands the new value back to the
+		/// The position is passed by ref, so a handler that changes it hands the new value back to the
 		/// native caller. The same applies to every ref parameter below.
 		/// </summary>
-		public void Progress(ref int value)
+		public void Progress(ref int position)
 		{
 			if (m_ProgressDelegate != null)
 			{
-				m_ProgressDelegate(ref value);
+				m_ProgressDelegate(ref position);
 			}
 		}
 
@@ -92,11 +92,11 @@ namespace ValdaNex
 			}
 		}
 
-		public void SplitZipFileProgress(ref int value)
+		public void SplitZipFileProgress(ref int progressValue)
 		{
 			if (m_SplitZipFileProgressDelegate != null)
 			{
-				m_SplitZipFileProgressDelegate(ref value);
+				m_SplitZipFileProgressDelegate(ref progressValue);
 			}
 		}
 
@@ -104,11 +104,11 @@ namespace ValdaNex
 		/// The arguments are passed through in the same order with no checks or conversion. If the
 		/// delegate signature changes, it must keep this order.
 		/// </summary>
-		public void ZipFileInformation(ref string fileName, ref int value1, ref int value2, ref int value3, ref int value4, ref int value5, ref int value6, ref string text, ref int value7, ref int value8, ref int value9, ref int value10, ref int value11, ref int value12)
+		public void ZipFileInformation(ref string fileName, ref int zipDay, ref int zipMonth, ref int zipYear, ref int zipHour, ref int zipMinute, ref int zipSecond, ref string zipCRC32, ref int zipSignature, ref int zipVersion, ref int zipCompressedSize, ref int zipUncompressedSize, ref int zipRatio, ref int zipCompressionType)
 		{
 			if (m_ZipFileInformationDelegate != null)
 			{
-				m_ZipFileInformationDelegate(ref fileName, ref value1, ref value2, ref value3, ref value4, ref value5, ref value6, ref text, ref value7, ref value8, ref value9, ref value10, ref value11, ref value12);
+				m_ZipFileInformationDelegate(ref fileName, ref zipDay, ref zipMonth, ref zipYear, ref zipHour, ref zipMinute, ref zipSecond, ref zipCRC32, ref zipSignature, ref zipVersion, ref zipCompressedSize, ref zipUncompressedSize, ref zipRatio, ref zipCompressionType);
 			}
 		}
 
@@ -148,12 +148,10 @@ namespace ValdaNex
 		/// </summary>
 		private void Init()
 		{
-			IConnectionPoint ppCP = null;
-			Guid riid = new Guid(new byte[] { 209, 167, 37, 200, 9, 75, 140, 77, 147, 188, 189, 148, 23, 243, 184, 85 });
-			// If the component does not expose this interface, ppCP may come back null and the
-			// following Advise fails.
-			m_ConnectionPointContainer.FindConnectionPoint(ref riid, out ppCP);
-			m_ConnectionPoint = (IConnectionPoint) ppCP;
+			Guid riid = typeof(__MaqZip).GUID;
+			// If the component does not expose this interface, the connection point may come back
+			// null and the following Advise fails.
+			m_ConnectionPointContainer.FindConnectionPoint(ref riid, out m_ConnectionPoint);
 			m_aEventSinkHelpers = new ArrayList();
 		}
 
@@ -173,11 +171,9 @@ namespace ValdaNex
 				// Each subscription gets its own sink and its own cookie, so one native event can
 				// reach several sinks. Each sink forwards only the delegate it was built with.
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
 				// Advise runs before the sink is stored. If it throws, nothing is added to the
 				// list and the lock is still released in finally.
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_ProgressDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
@@ -249,9 +245,7 @@ namespace ValdaNex
 					Init();
 				}
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_FinishedDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
@@ -312,9 +306,7 @@ namespace ValdaNex
 					Init();
 				}
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_CreatingDirDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
@@ -375,9 +367,7 @@ namespace ValdaNex
 					Init();
 				}
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_ErrorcodeDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
@@ -438,9 +428,7 @@ namespace ValdaNex
 					Init();
 				}
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_SystemErrorCodeDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
@@ -501,9 +489,7 @@ namespace ValdaNex
 					Init();
 				}
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_SplitZipFileProgressDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
@@ -564,9 +550,7 @@ namespace ValdaNex
 					Init();
 				}
 				__MaqZip_SinkHelper obj = new __MaqZip_SinkHelper();
-				int pdwCookie = 0;
-				m_ConnectionPoint.Advise(obj, out pdwCookie);
-				obj.m_dwCookie = pdwCookie;
+				m_ConnectionPoint.Advise(obj, out obj.m_dwCookie);
 				obj.m_ZipFileInformationDelegate = val;
 				m_aEventSinkHelpers.Add(obj);
 			}
