@@ -10,9 +10,6 @@ Namespace OpenNETCF.Desktop.Communication
         Programs
     End Enum
 
-    Public Class ActiveSync
-    End Class
-
     Public Class FileInformation
         Public Property FileName As String
     End Class
@@ -31,8 +28,6 @@ Namespace OpenNETCF.Desktop.Communication
                 Return Not String.IsNullOrEmpty(root) AndAlso Directory.Exists(root)
             End Get
         End Property
-
-        Public ReadOnly Property ActiveSync As New ActiveSync
 
         Public Sub Connect()
         End Sub

@@ -32,8 +32,8 @@ Module Module1
             If Dir("*.agc") > "" Then
                 VCRutaMDB = ""
                 VCRutaSDF = ""
-                Dim VECalendario As New Ventana(1)
-                VECalendario.Dispose()
+                Dim VEDescomprimir As New Ventana(1)
+                VEDescomprimir.Dispose()
                 ' The paths were just cleared, so this passes only if something during Ventana(1)
                 ' assigns the public VCRutaMDB and VCRutaSDF.
                 If VCRutaMDB > "" And VCRutaSDF > "" Then
@@ -64,18 +64,18 @@ Module Module1
             End If
         Else
             For VINumeroArgumento = 0 To args.Length - 1
-                Dim VITextoXML As String = args(VINumeroArgumento)
+                Dim VITextoArgumento As String = args(VINumeroArgumento)
                 ' Options take the form -NAME:value, with NAME in any case. An option without a
                 ' colon, such as a bare -ID, is ignored.
-                If Left(VITextoXML, 1) = "-" Then
-                    Dim VIPosicionDosPuntos As Integer = InStr(VITextoXML, ":", CompareMethod.Binary)
+                If Left(VITextoArgumento, 1) = "-" Then
+                    Dim VIPosicionDosPuntos As Integer = InStr(VITextoArgumento, ":", CompareMethod.Binary)
                     If VIPosicionDosPuntos > 0 Then
-                        Dim VICampo As String = Left(VITextoXML, VIPosicionDosPuntos - 1)
+                        Dim VICampo As String = Left(VITextoArgumento, VIPosicionDosPuntos - 1)
                         VICampo = Mid(VICampo, 2)
-                        VITextoXML = Mid(VITextoXML, VIPosicionDosPuntos + 1)
+                        VITextoArgumento = Mid(VITextoArgumento, VIPosicionDosPuntos + 1)
                         Select Case UCase(VICampo)
                             Case "BSDF"
-                                VCRutaSDF = VITextoXML
+                                VCRutaSDF = VITextoArgumento
 
                                 ' A path to a missing file is cleared, which later stops the
                                 ' transformation.
@@ -84,7 +84,7 @@ Module Module1
                                     VCRutaSDF = ""
                                 End If
                             Case "BMDB"
-                                VCRutaMDB = VITextoXML
+                                VCRutaMDB = VITextoArgumento
 
                                 If Dir(VCRutaMDB) > "" Then
                                 Else
@@ -94,10 +94,10 @@ Module Module1
                                 ' "1" means MDB to SDF and "0" means SDF to MDB. Any other value
                                 ' neither copies nor transforms, though both databases are still
                                 ' opened.
-                                VITipoTransformacion = VITextoXML
+                                VITipoTransformacion = VITextoArgumento
                             Case "NOCOPIAR"
                                 ' A value of 1 sets VIHacerCopia, which turns the device copy off.
-                                If ValorCadena(VITextoXML) = 1 Then
+                                If ValorCadena(VITextoArgumento) = 1 Then
                                     VIHacerCopia = True
                                 Else
                                     VIHacerCopia = False
@@ -135,9 +135,8 @@ Module Module1
             VCConexionPDA.ConnectionString = VIConnectionStringSDF
             VCConexionPDA.Open()
 
-            Dim VCNombreArchivoMDB As String = VCRutaMDB
             Dim VIConnectionStringMDB As String = "Provider=Microsoft.Jet.OLEDB.4.0;" & _
-                                                   "Data Source=" & VCNombreArchivoMDB
+                                                   "Data Source=" & VCRutaMDB
             VCConexionPDAAccess.ConnectionString = VIConnectionStringMDB
             VCConexionPDAAccess.Open()
 
@@ -640,7 +639,6 @@ Module Module1
         Dim VIRapi As New RAPI
 
         If VIRapi.DevicePresent = True Then
-            Dim activesync As ActiveSync = VIRapi.ActiveSync
             VIRapi.Connect()
 
             Dim VIRuta_Programa_Archivo_Final As String = ""
@@ -843,7 +841,7 @@ Module Module1
         If VCError > "" Then VCError = VCError & ". "
         Dim VIFechaCorrecta As Boolean = False
         Dim VIFecha As String = ""
-        Dim VIConexion As System.Data.SqlServerCe.SqlCeCommand
+        Dim VIComando As System.Data.SqlServerCe.SqlCeCommand
         Dim VISentenciaSQL As String
         Dim VIDataReader As System.Data.SqlServerCe.SqlCeDataReader
         Dim VI As Integer = 0
@@ -870,8 +868,8 @@ Module Module1
             End Select
             VISentenciaSQL = VISentenciaSQL & ") "
             Try
-                VIConexion = New System.Data.SqlServerCe.SqlCeCommand(VISentenciaSQL, VCConexionPDA)
-                VIDataReader = VIConexion.ExecuteReader()
+                VIComando = New System.Data.SqlServerCe.SqlCeCommand(VISentenciaSQL, VCConexionPDA)
+                VIDataReader = VIComando.ExecuteReader()
                 If VIDataReader.Read Then
                     VIFecha = VIDataReader.GetDateTime(0).ToString("dd/MM/yy", Globalization.CultureInfo.InvariantCulture)
                 End If
